@@ -20,13 +20,15 @@ Public NotInheritable Class MainPage
     Dim imgsizecout As Single
 
     Dim result
+    ' The camera's address: CAMERA_URL, else the camera's own Wi-Fi address.
+    Dim cameraurl As String = If(Environment.GetEnvironmentVariable("CAMERA_URL"), "http://192.168.0.1")
 
     Protected Overrides Sub OnNavigatedTo(ByVal e As NavigationEventArgs)
     End Sub
 
     Public Async Function GetParamlist() As Task
 
-        Dim Url As String = "http://192.168.0.1/v1/props/camera"
+        Dim Url As String = cameraurl & "/v1/props/camera"
         Dim request As WebRequest = WebRequest.Create(Url)
         'custom details for request
         request.Credentials = CredentialCache.DefaultCredentials

@@ -20,7 +20,7 @@ Partial Public NotInheritable Class MainPage
     ''' </summary>
     Public Async Function GetParamlist() As Task
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("http://192.168.0.1/v1/props/camera")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(cameraurl & "/v1/props/camera")
             request.Credentials = System.Net.CredentialCache.DefaultCredentials
             request.Method = "GET"
             Dim response As System.Net.WebResponse = Await request.GetResponseAsync().ConfigureAwait(False)
@@ -129,7 +129,7 @@ Partial Public NotInheritable Class MainPage
     ''' </summary>
     Public Async Function Snap() As Task
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("http://192.168.0.1/v1/camera/shoot")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(cameraurl & "/v1/camera/shoot")
             request.Credentials = System.Net.CredentialCache.DefaultCredentials
             request.Method = "POST"
             Dim postData As String = "af=on"
@@ -157,7 +157,7 @@ Partial Public NotInheritable Class MainPage
     ''' </summary>
     Public Async Function GetLast() As Task
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("http://192.168.0.1/v1/photos/latest/info")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(cameraurl & "/v1/photos/latest/info")
             request.Credentials = System.Net.CredentialCache.DefaultCredentials
             request.Method = "GET"
             Dim response As System.Net.WebResponse = Await request.GetResponseAsync().ConfigureAwait(False)
@@ -168,7 +168,7 @@ Partial Public NotInheritable Class MainPage
             res = JsonConvert.DeserializeObject(txt)
             Dim tdir As String = res("dir").ToString
             Dim tfile As String = res("file").ToString
-            lastfile = "http://192.168.0.1/v1/photos/" & tdir & "/" & tfile & "?size=view"
+            lastfile = cameraurl & "/v1/photos/" & tdir & "/" & tfile & "?size=view"
         Catch ex As Exception
 
         End Try
@@ -177,7 +177,7 @@ Partial Public NotInheritable Class MainPage
 
     Public Async Function Getfilelist() As Task
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("http://192.168.0.1/v1/photos")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(cameraurl & "/v1/photos")
             request.Credentials = System.Net.CredentialCache.DefaultCredentials
             request.Method = "GET"
             Dim response As System.Net.WebResponse = Await request.GetResponseAsync().ConfigureAwait(False)
@@ -287,7 +287,7 @@ Partial Public NotInheritable Class MainPage
     ''' </summary>
     Public Async Function Setparam(field As String, value As String) As Task
         Try
-            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create("http://192.168.0.1/v1/params/camera")
+            Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(cameraurl & "/v1/params/camera")
             request.Credentials = System.Net.CredentialCache.DefaultCredentials
             request.Method = "PUT"
             Dim postData As String = field & "=" & value

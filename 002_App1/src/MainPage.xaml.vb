@@ -22,6 +22,10 @@ Public NotInheritable Class MainPage
     ''' </summary>
     Dim result
     Dim lastfile As String
+    ''' <summary>
+    ''' The camera's address: CAMERA_URL, else the camera's own Wi-Fi address.
+    ''' </summary>
+    Dim cameraurl As String = If(Environment.GetEnvironmentVariable("CAMERA_URL"), "http://192.168.0.1")
     Dim filelist
     ''' <summary>
     ''' This is the busy flag. It is False while a camera request runs, and shooting, the countdown
@@ -111,7 +115,7 @@ Public NotInheritable Class MainPage
         TXT_INF.Text = CStr(L_FILES.SelectedValue)
         Try
             Dim uriSource As New BitmapImage()
-            uriSource.UriSource = New Uri("http://192.168.0.1/v1/photos/" & L_FILES.SelectedValue & "?size=view", UriKind.Absolute)
+            uriSource.UriSource = New Uri(cameraurl & "/v1/photos/" & L_FILES.SelectedValue & "?size=view", UriKind.Absolute)
             IMG_PHOTO.Stretch = Stretch.Uniform
             IMG_PHOTO.Source = uriSource
         Catch ex As Exception
