@@ -31,20 +31,20 @@ Public NotInheritable Class MainPage
     ''' This is the busy flag. It is False while a camera request runs, and shooting, the countdown
     ''' shot and LAST only act while it is True.
     ''' </summary>
-    Dim ind As Boolean
+    Dim ind As Boolean = True
     ''' <summary>
     ''' When False, list selection changes are not sent to the camera. CMD_PARAM_Click clears it
     ''' while it refills the lists.
     ''' </summary>
     Dim ind2 As Boolean
 
-    Dim Timer1 As DispatcherTimer
+    Dim Timer1 As New DispatcherTimer
 
     Protected Overrides Sub OnNavigatedTo(e As NavigationEventArgs)
 
     End Sub
 
-    Private Sub MainPage_Loaded(sender As Object, e As RoutedEventArgs)
+    Private Sub MainPage_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
         S_DELAY.Visibility = Windows.UI.Xaml.Visibility.Collapsed
         T_TIME.Visibility = Windows.UI.Xaml.Visibility.Collapsed

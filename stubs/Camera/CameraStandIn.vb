@@ -18,6 +18,7 @@ Public NotInheritable Class CameraStandIn
     Private ReadOnly props As JObject
     ''' <summary>The photos: each dir has a name and a files array, the newest dir last.</summary>
     Private ReadOnly dirs As JArray
+    Private closing As Boolean
 
     Public Sub New(port As Integer, stateFile As String, log As TextWriter)
         Dim state = JObject.Parse(File.ReadAllText(stateFile))
@@ -35,7 +36,7 @@ Public NotInheritable Class CameraStandIn
             Do
                 Answer(listener.GetContext())
             Loop
-        Catch ex As Exception When Not listener.IsListening
+        Catch ex As Exception When closing
         End Try
     End Sub
 
@@ -93,6 +94,7 @@ Public NotInheritable Class CameraStandIn
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        closing = True
         listener.Close()
     End Sub
 End Class
