@@ -15,6 +15,7 @@ Public Class MainPageTests
     <Fact>
     Public Sub SliderMovedBeforeGetParametersSelectsNothing()
         Dim pages = Screen.Run(App, Screen.FreePort(), "slide S_ISO 2")
+        Assert.DoesNotContain("error", pages(1))
         Assert.Equal("Visibility=Visible  Minimum=0  Maximum=100  Value=2", Screen.Line(pages(1), "S_ISO"))
         Assert.Equal("Visibility=Visible  Items=[]  SelectedIndex=-1  SelectedValue=", Screen.Line(pages(1), "L_ISO"))
     End Sub

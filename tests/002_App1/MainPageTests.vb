@@ -19,6 +19,7 @@ Public Class MainPageTests
     <Fact>
     Public Sub SliderMovedBeforeGetParametersSelectsNothing()
         Dim pages = Screen.Run(App, Screen.FreePort(), "slide S_AV 1")
+        Assert.DoesNotContain("error", pages(1))
         Assert.Equal("Visibility=Visible  Items=[]  SelectedIndex=-1  SelectedValue=", Screen.Line(pages(1), "L_AV"))
     End Sub
 
