@@ -57,6 +57,10 @@ Public NotInheritable Class MainPage
         Await GetParamlist()
 
         CMD_PARAM.Content = imgsizecout
+        L_ISO.Items.Clear()
+        L_AV.Items.Clear()
+        L_TV.Items.Clear()
+        L_XV.Items.Clear()
 
         For Each v In result("svList")
             L_ISO.Items.Add(v)

@@ -15,7 +15,7 @@ Partial Public NotInheritable Class MainPage
     Inherits Page
 
     ''' <summary>
-    ''' Errors are swallowed, so callers cannot tell a failure from a success. ConfigureAwait(False)
+    ''' Errors are passed on to the caller, so it can tell a failure from a success. ConfigureAwait(False)
     ''' is allowed because only fields are touched here, not controls.
     ''' </summary>
     Public Async Function GetParamlist() As Task
@@ -27,10 +27,11 @@ Partial Public NotInheritable Class MainPage
             Dim dataStream As System.IO.Stream = response.GetResponseStream()
             Dim reader As System.IO.StreamReader = New System.IO.StreamReader(dataStream)
             tmptxt = Await reader.ReadToEndAsync().ConfigureAwait(False)
+            response.Dispose()
             result = JsonConvert.DeserializeObject(tmptxt)
             imgsizecout = result("svList").count
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
 
@@ -145,6 +146,7 @@ Partial Public NotInheritable Class MainPage
 
             Dim response As System.Net.WebResponse = Await request.GetResponseAsync()
             TXT_INF.Text = DirectCast(response, System.Net.HttpWebResponse).StatusDescription
+            response.Dispose()
         Catch ex As Exception
 
         End Try
@@ -164,6 +166,7 @@ Partial Public NotInheritable Class MainPage
             Dim dataStream As System.IO.Stream = response.GetResponseStream()
             Dim reader As System.IO.StreamReader = New System.IO.StreamReader(dataStream)
             Dim txt As String = Await reader.ReadToEndAsync().ConfigureAwait(False)
+            response.Dispose()
             Dim res
             res = JsonConvert.DeserializeObject(txt)
             Dim tdir As String = res("dir").ToString
@@ -184,6 +187,7 @@ Partial Public NotInheritable Class MainPage
             Dim dataStream As System.IO.Stream = response.GetResponseStream()
             Dim reader As System.IO.StreamReader = New System.IO.StreamReader(dataStream)
             Dim filelisttxt As String = Await reader.ReadToEndAsync().ConfigureAwait(False)
+            response.Dispose()
             filelist = JsonConvert.DeserializeObject(filelisttxt)
         Catch ex As Exception
 
@@ -298,8 +302,9 @@ Partial Public NotInheritable Class MainPage
             dataStream.Dispose()
             Dim response As System.Net.WebResponse = Await request.GetResponseAsync()
             TXT_INF.Text = DirectCast(response, System.Net.HttpWebResponse).StatusDescription
+            response.Dispose()
         Catch ex As Exception
-
+            TXT_INF.Text = ex.Message
         End Try
     End Function
 
