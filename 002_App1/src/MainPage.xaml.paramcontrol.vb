@@ -37,11 +37,11 @@ Partial Public NotInheritable Class MainPage
 
 
     ''' <summary>
-    ''' ind2 stays False while the lists are cleared and refilled, so these selections and slider
-    ''' moves are not PUT back. It is set True again even if loading fails.
+    ''' sendChanges stays False while the lists are cleared and refilled, so these selections and
+    ''' slider moves are not PUT back. It is set True again even if loading fails.
     ''' </summary>
     Private Async Sub CMD_PARAM_Click(sender As Object, e As RoutedEventArgs) Handles CMD_PARAM.Click
-        ind2 = False
+        sendChanges = False
         Try
             Await GetParamlist()
             CMD_PARAM.Content = "Get Parameters ... OK"
@@ -120,7 +120,7 @@ Partial Public NotInheritable Class MainPage
         Catch ex As Exception
 
         End Try
-        ind2 = True
+        sendChanges = True
     End Sub
 
 
@@ -222,11 +222,11 @@ Partial Public NotInheritable Class MainPage
 
 
     Private Async Sub CMD_LAST_Click(sender As Object, e As RoutedEventArgs) Handles CMD_LAST.Click
-        If ind Then
-            ind = False
+        If idle Then
+            idle = False
             Await GetLast()
             showimage()
-            ind = True
+            idle = True
         End If
     End Sub
 
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class MainPage
 
         S_DELAY.Visibility = Windows.UI.Xaml.Visibility.Collapsed
         T_TIME.Visibility = Windows.UI.Xaml.Visibility.Collapsed
-        If ind Then
+        If idle Then
             If T_COUNT.Visibility = Windows.UI.Xaml.Visibility.Visible Then
                 Timer1.Stop()
                 T_COUNT.Visibility = Windows.UI.Xaml.Visibility.Collapsed
@@ -252,7 +252,7 @@ Partial Public NotInheritable Class MainPage
                 End If
             End If
 
-            ind = False
+            idle = False
             Await Snap()
             ' "XXX" is a marker that GetLast overwrites on success. Polling runs at most 5 times,
             ' 2 s apart, which is about 10 s, and stops at the first success.
@@ -264,21 +264,21 @@ Partial Public NotInheritable Class MainPage
                 cout -= 1
             End While
             showimage()
-            ind = True
+            idle = True
         End If
 
     End Sub
 
 
     ''' <summary>
-    ''' ind is cleared during the PUT so that shooting and LAST wait until it finishes.
+    ''' idle is cleared during the PUT so that shooting and LAST wait until it finishes.
     ''' </summary>
     Private Async Sub L_MODE_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles L_MODE.SelectionChanged
         Try
-            If ind2 Then
-                ind = False
+            If sendChanges Then
+                idle = False
                 Await Setparam(L_MODE.Tag, L_MODE.SelectedValue)
-                ind = True
+                idle = True
             End If
         Catch ex As Exception
 
@@ -310,10 +310,10 @@ Partial Public NotInheritable Class MainPage
 
     Private Async Sub L_XV_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles L_XV.SelectionChanged
         Try
-            If ind2 Then
-                ind = False
+            If sendChanges Then
+                idle = False
                 Await Setparam(L_XV.Tag, L_XV.SelectedValue)
-                ind = True
+                idle = True
             End If
         Catch ex As Exception
 
@@ -322,10 +322,10 @@ Partial Public NotInheritable Class MainPage
 
     Private Async Sub L_ISO_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles L_ISO.SelectionChanged
         Try
-            If ind2 Then
-                ind = False
+            If sendChanges Then
+                idle = False
                 Await Setparam(L_ISO.Tag, L_ISO.SelectedValue)
-                ind = True
+                idle = True
             End If
         Catch ex As Exception
 
@@ -334,10 +334,10 @@ Partial Public NotInheritable Class MainPage
 
     Private Async Sub L_AV_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles L_AV.SelectionChanged
         Try
-            If ind2 Then
-                ind = False
+            If sendChanges Then
+                idle = False
                 Await Setparam(L_AV.Tag, L_AV.SelectedValue)
-                ind = True
+                idle = True
             End If
         Catch ex As Exception
 
@@ -346,11 +346,11 @@ Partial Public NotInheritable Class MainPage
 
     Private Async Sub L_TV_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles L_TV.SelectionChanged
         Try
-            If ind2 Then
-                ind = False
+            If sendChanges Then
+                idle = False
                 ' "/" is turned back into "." before sending, so "1/250" is sent as "tv=1.250".
                 Await Setparam(L_TV.Tag, L_TV.SelectedValue.ToString.Replace("/", "."))
-                ind = True
+                idle = True
             End If
         Catch ex As Exception
 
@@ -366,8 +366,8 @@ Partial Public NotInheritable Class MainPage
         If T_COUNT.Text = "0" Then
             Timer1.Stop()
             T_COUNT.Visibility = Windows.UI.Xaml.Visibility.Collapsed
-            If ind Then
-                ind = False
+            If idle Then
+                idle = False
                 Await Snap()
                 lastfile = "XXX"
                 Dim cout As Single = 5
@@ -377,7 +377,7 @@ Partial Public NotInheritable Class MainPage
                     cout -= 1
                 End While
                 showimage()
-                ind = True
+                idle = True
             End If
         End If
     End Sub

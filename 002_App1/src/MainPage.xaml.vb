@@ -28,15 +28,15 @@ Public NotInheritable Class MainPage
     Dim cameraurl As String = If(Environment.GetEnvironmentVariable("CAMERA_URL"), "http://192.168.0.1")
     Dim filelist
     ''' <summary>
-    ''' This is the busy flag. It is False while a camera request runs, and shooting, the countdown
-    ''' shot and LAST only act while it is True.
+    ''' False while a camera request runs. Shooting, the countdown shot and LAST only act while it
+    ''' is True.
     ''' </summary>
-    Dim ind As Boolean = True
+    Dim idle As Boolean = True
     ''' <summary>
     ''' When False, list selection changes are not sent to the camera. CMD_PARAM_Click clears it
     ''' while it refills the lists.
     ''' </summary>
-    Dim ind2 As Boolean
+    Dim sendChanges As Boolean
 
     Dim Timer1 As New DispatcherTimer
 
