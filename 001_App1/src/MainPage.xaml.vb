@@ -17,7 +17,7 @@ Imports Newtonsoft.Json
 Public NotInheritable Class MainPage
     Inherits Page
     Dim txt As String
-    Dim imgsizecout As Single
+    Dim isoCount As Single
 
     Dim result
     ' The camera's address: CAMERA_URL, else the camera's own Wi-Fi address.
@@ -48,7 +48,7 @@ Public NotInheritable Class MainPage
         ' result is untyped, so the lookups below are late-bound and expect a JSON object holding
         ' svList, avList, tvList and xvList arrays.
         result = JsonConvert.DeserializeObject(txt)
-        imgsizecout = result("svList").count
+        isoCount = result("svList").count
     End Function
 
     Private Async Sub CMD_PARAM_Click(sender As Object, e As RoutedEventArgs) Handles CMD_PARAM.Click
@@ -56,7 +56,7 @@ Public NotInheritable Class MainPage
         ' thread.
         Await GetParamlist()
 
-        CMD_PARAM.Content = imgsizecout
+        CMD_PARAM.Content = isoCount
         L_ISO.Items.Clear()
         L_AV.Items.Clear()
         L_TV.Items.Clear()

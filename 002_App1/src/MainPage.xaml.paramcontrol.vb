@@ -29,7 +29,7 @@ Partial Public NotInheritable Class MainPage
             tmptxt = Await reader.ReadToEndAsync().ConfigureAwait(False)
             response.Dispose()
             result = JsonConvert.DeserializeObject(tmptxt)
-            imgsizecout = result("svList").count
+            isoCount = result("svList").count
         Catch ex As Exception
             Throw
         End Try
@@ -257,11 +257,11 @@ Partial Public NotInheritable Class MainPage
             ' "XXX" is a marker that GetLast overwrites on success. Polling runs at most 5 times,
             ' 2 s apart, which is about 10 s, and stops at the first success.
             lastfile = "XXX"
-            Dim cout As Single = 5
-            While lastfile = "XXX" And cout > 0
+            Dim triesLeft As Single = 5
+            While lastfile = "XXX" And triesLeft > 0
                 Await Task.Delay(2000)
                 Await GetLast()
-                cout -= 1
+                triesLeft -= 1
             End While
             showimage()
             idle = True
@@ -370,11 +370,11 @@ Partial Public NotInheritable Class MainPage
                 idle = False
                 Await Snap()
                 lastfile = "XXX"
-                Dim cout As Single = 5
-                While lastfile = "XXX" And cout > 0
+                Dim triesLeft As Single = 5
+                While lastfile = "XXX" And triesLeft > 0
                     Await Task.Delay(2000)
                     Await GetLast()
-                    cout -= 1
+                    triesLeft -= 1
                 End While
                 showimage()
                 idle = True

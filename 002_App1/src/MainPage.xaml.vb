@@ -15,7 +15,7 @@ Public NotInheritable Class MainPage
     Inherits Page
 
     Dim tmptxt As String
-    Dim imgsizecout As Single
+    Dim isoCount As Single
     ''' <summary>
     ''' This holds the parsed camera properties from GetParamlist. It keeps its previous contents if
     ''' a refresh fails.
@@ -93,10 +93,10 @@ Public NotInheritable Class MainPage
     Sub showimage()
         Try
             TXT_INF.Text = lastfile
-            Dim uriSource As New BitmapImage()
-            uriSource.UriSource = New Uri(lastfile, UriKind.Absolute)
+            Dim bitmap As New BitmapImage()
+            bitmap.UriSource = New Uri(lastfile, UriKind.Absolute)
             IMG_PHOTO.Stretch = Stretch.Uniform
-            IMG_PHOTO.Source = uriSource
+            IMG_PHOTO.Source = bitmap
         Catch ex As Exception
 
         End Try
@@ -114,10 +114,10 @@ Public NotInheritable Class MainPage
     Private Sub L_FILES_Tapped(sender As Object, e As TappedRoutedEventArgs) Handles L_FILES.Tapped
         TXT_INF.Text = CStr(L_FILES.SelectedValue)
         Try
-            Dim uriSource As New BitmapImage()
-            uriSource.UriSource = New Uri(cameraurl & "/v1/photos/" & L_FILES.SelectedValue & "?size=view", UriKind.Absolute)
+            Dim bitmap As New BitmapImage()
+            bitmap.UriSource = New Uri(cameraurl & "/v1/photos/" & L_FILES.SelectedValue & "?size=view", UriKind.Absolute)
             IMG_PHOTO.Stretch = Stretch.Uniform
-            IMG_PHOTO.Source = uriSource
+            IMG_PHOTO.Source = bitmap
         Catch ex As Exception
 
         End Try
