@@ -42,7 +42,6 @@ Public NotInheritable Class MainPage
         Dim reader As New StreamReader(dataStream)
 
         'show reply
-        Dim messages As String = txt
         txt = Await reader.ReadToEndAsync().ConfigureAwait(False)
 
         ' result is untyped, so the lookups below are late-bound and expect a JSON object holding
@@ -90,7 +89,7 @@ Public NotInheritable Class MainPage
             L_XV.Items.Add(v)
         Next
         ' Math.Round rounds halves to even, so 5 items pick index 2 and 7 items pick index 4.
-        L_XV.SelectedIndex = Math.Round(Math.Round(L_XV.Items.Count / 2, 0))
+        L_XV.SelectedIndex = Math.Round(L_XV.Items.Count / 2)
         S_XV.Maximum = L_XV.Items.Count - 1
         S_XV.Value = L_XV.SelectedIndex
     End Sub

@@ -48,7 +48,6 @@ Partial Public NotInheritable Class MainPage
             L_ISO.Items.Clear()
             L_AV.Items.Clear()
             L_TV.Items.Clear()
-            L_ISO.Items.Clear()
             L_XV.Items.Clear()
             L_MODE.Items.Clear()
             For Each o In result("svList")
